@@ -38,7 +38,8 @@ Module Globals
     strDataDirectory As String, strUserFilesDirectory As String
     Public intLogsTTLWeeks As Integer = 2
     Public strMyCallsign As String, strMyCallsignSuffix As String, strMyGS As String, strTargetARQCallsign As String,
-    strLastCallsignCalled As String, strARQBeaconText As String, strFECBeaconText As String
+    strLastCallsignCalled As String, strARQBeaconText As String, strFECBeaconText As String,
+    strLastCallsignPINGed As String, strPingTarget As String
     ''' <summary>
     ''' Declared with upper bound 10, which gives 11 slots numbered 0 to 10.
     ''' </summary>
@@ -52,7 +53,7 @@ Module Globals
     strTCPIPAddress As String = "127.0.0.1", strBlueToothPairing As String = "none",
     strCaptureDevice As String, strPlaybackDevice As String,
     strMode As String, strFECMode As String = "", strFECFrameType As String = ""
-    Public intDataPort As Integer, intCallRepeats As Integer, intBeaconInterval As Integer,
+    Public intDataPort As Integer, intCallRepeats As Integer, intBeaconInterval As Integer, intPingRepeats As Integer,
     intSquelch As Integer = 5, intBusyDet As Integer = 5,
     intTrailer As Integer = 0, intLeader As Integer = 160, intARQTimeout As Integer
     Public intSessionLeft As Integer, intSessionWidth As Integer,

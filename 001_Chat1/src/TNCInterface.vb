@@ -170,7 +170,7 @@ Public Class TNCInterface
             Case "SERIAL"
 
                 If IsNothing(objSerial) Then objSerial = New SerialPort
-                objSerial.PortName = strSerialCOMport
+                objSerial.PortName = strSerialPort
                 objSerial.BaudRate = intSerialBaud
                 objSerial.Parity = IO.Ports.Parity.None
                 objSerial.StopBits = IO.Ports.StopBits.One
