@@ -139,7 +139,7 @@ Public Class ChatTests
             Assert.Equal({"True", "N0CALL at @UTC", "60"}, {objSaved.GetString("ARDOP Chat", "Enable Beacon", ""),
                           objSaved.GetString("ARDOP Chat", "FEC Beacon Text", ""), objSaved.GetString("ARDOP Chat", "Beacon Interval", "")})
 
-            Assert.True(PumpUntil(Function() objMain.rtbSession.Text.Contains("FECSEND TRUE")))
+            Assert.True(PumpUntil(Function() objMain.rtbSession.Text.Contains("FECSEND TRUE") And objMain.rtbSession.Text.Contains("R  N0CALL")))
             blnEnableBeacon = False
             Assert.Matches("S  N0CALL at \d{4}/\d\d/\d\d \d\d:\d\d\n(.*\n)*C  FECSEND TRUE\n", objMain.rtbSession.Text)
             Assert.InRange((dttNextBeacon - Now).TotalMinutes, 53.9, 66)
