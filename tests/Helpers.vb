@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
 
