@@ -24,17 +24,23 @@ Public Class ChatTests
     End Sub
 
     <Fact>
-    Public Sub WithoutATNCTheWindowSaysSoAndTheLogHasTheTimeout()
-        File.Delete(ChatFile("Logs/Chat Exceptions " & Format(Date.UtcNow, "yyyyMMdd") & ".log"))
-        Dim objMain As Main = OpenChat("TCPIP Port=48535")
-        Try
-            Assert.True(PumpUntil(Function() objMain.rtbSession.Text <> ""))
-            Assert.Equal("F  *** Could not reach the TNC" & vbLf, objMain.rtbSession.Text)
-            Assert.Contains("10 sec Timeout. Could not connect to TNC TCPIP Ports 48535 and 48536",
-                            File.ReadAllText(ChatFile("Logs/Chat Exceptions " & Format(Date.UtcNow, "yyyyMMdd") & ".log")))
-        Finally
-            objMain.Close()
-        End Try
+    Public Sub WithoutATNCOrItsSerialPortTheWindowSaysSoAndTheLogHasWhy()
+        For Each strLog As String In {"Chat", "Chat1"}
+            File.Delete(ChatFile("Logs/" & strLog & " Exceptions " & Format(Date.UtcNow, "yyyyMMdd") & ".log"))
+        Next
+        For Each strLink As String In {"TCPIP Port=48535", "Serial Port=/dev/ttyNONE"}
+            Dim objMain As Main = OpenChat(strLink)
+            Try
+                Assert.True(PumpUntil(Function() objMain.rtbSession.Text <> ""))
+                Assert.Equal("F  *** Could not reach the TNC" & vbLf, objMain.rtbSession.Text)
+            Finally
+                objMain.Close()
+            End Try
+        Next
+        Assert.Contains("10 sec Timeout. Could not connect to TNC TCPIP Ports 48535 and 48536",
+                        File.ReadAllText(ChatFile("Logs/Chat Exceptions " & Format(Date.UtcNow, "yyyyMMdd") & ".log")))
+        Assert.Contains("Serial link startup, Err: ",
+                        File.ReadAllText(ChatFile("Logs/Chat1 Exceptions " & Format(Date.UtcNow, "yyyyMMdd") & ".log")))
     End Sub
 
     <Fact>
@@ -121,19 +127,28 @@ Public Class ChatTests
     End Sub
 
     <Fact>
-    Public Sub BeaconSetupSavesTheBeaconWhichGoesOutWithItsTime()
-        Dim intInterval As Integer
+    Public Sub BeaconSetupRefusesALongTextAndSavesTheBeaconWhichGoesOutWithItsTime()
+        Dim intInterval As Integer, blnSentRefused, blnEnabledRefused As Boolean
+        dttNextBeacon = Nothing
         Dim objMain As Main = OpenChat("Beacon Interval=90")
         Try
             WhenShown(Of BeaconSetup)(Sub(dlgBeacon)
                                           intInterval = CInt(dlgBeacon.nudBeaconInterval.Value)
                                           dlgBeacon.chkBeacon.Checked = True
+                                          ' A text over 64 characters is refused with a message and changes nothing.
+                                          dlgBeacon.txtFECBeacon.Text = New String("X"c, 65)
+                                          WhenShown(Of Form)(Sub(dlgMessage) dlgMessage.Close())
+                                          dlgBeacon.btnUpdate.PerformClick()
+                                          blnSentRefused = PumpUntil(Function() objMain.rtbSession.Text.Contains("FECSEND"), 1)
+                                          blnEnabledRefused = blnEnableBeacon
                                           dlgBeacon.txtFECBeacon.Text = "N0CALL at @UTC"
                                           dlgBeacon.btnUpdate.PerformClick()
                                       End Sub)
             objMain.mnuBeaconSetup.PerformClick()
 
             Assert.Equal(60, intInterval)
+            Assert.False(blnSentRefused)
+            Assert.False(blnEnabledRefused)
             Assert.InRange((dttNextBeacon - Now).TotalSeconds, 3, 5)
             Dim objSaved As New INIFile(ChatFile("Chat.ini"))
             Assert.Equal({"True", "N0CALL at @UTC", "60"}, {objSaved.GetString("ARDOP Chat", "Enable Beacon", ""),

@@ -32,10 +32,10 @@ Friend Module Helpers
     End Function
 
     ''' <summary>
-    ''' Pumps the message loop until fncDone holds or 15 s pass.
+    ''' Pumps the message loop until fncDone holds or intSeconds pass.
     ''' </summary>
-    Friend Function PumpUntil(fncDone As Func(Of Boolean)) As Boolean
-        Dim dttEnd As Date = Now.AddSeconds(15)
+    Friend Function PumpUntil(fncDone As Func(Of Boolean), Optional intSeconds As Integer = 15) As Boolean
+        Dim dttEnd As Date = Now.AddSeconds(intSeconds)
         Do Until fncDone()
             If Now > dttEnd Then Return False
             Application.DoEvents()
@@ -45,14 +45,14 @@ Friend Module Helpers
     End Function
 
     ''' <summary>
-    ''' Runs objAction on the dialog of type T once it is shown, from a timer on this thread, so a
-    ''' ShowDialog that the test starts next can be answered.
+    ''' Runs objAction on the newest open dialog of type T once it is shown, from a timer on this
+    ''' thread, so a ShowDialog (or, with T Form, a message box) that the test starts next can be answered.
     ''' </summary>
     Friend Sub WhenShown(Of T As Form)(objAction As Action(Of T))
         Dim tmrDrive As New Windows.Forms.Timer
         tmrDrive.Interval = 100
         AddHandler tmrDrive.Tick, Sub()
-                                      Dim objForm As T = Application.OpenForms.OfType(Of T).FirstOrDefault
+                                      Dim objForm As T = Application.OpenForms.OfType(Of T).LastOrDefault
                                       If objForm Is Nothing OrElse Not objForm.Visible Then Exit Sub
                                       tmrDrive.Dispose()
                                       objAction(objForm)

@@ -11,7 +11,6 @@ Public Class BeaconSetup
 
 
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
-        blnEnableBeacon = chkBeacon.Checked
         ' Trimmed length must be 64 or less; otherwise nothing is saved and the form stays open.
         If txtFECBeacon.Text.Trim.Length < 65 Then
             strFECBeaconText = txtFECBeacon.Text.Trim
@@ -19,6 +18,7 @@ Public Class BeaconSetup
             MsgBox("FEC beacon text must be 64 characters or less!", MsgBoxStyle.Information)
             Exit Sub
         End If
+        blnEnableBeacon = chkBeacon.Checked
         intBeaconInterval = nudBeaconInterval.Value
         objINIFile.WriteString("ARDOP Chat", "Enable Beacon", blnEnableBeacon.ToString)
         objINIFile.WriteString("ARDOP Chat", "FEC Beacon Text", strFECBeaconText)

@@ -178,6 +178,7 @@ Public Class TNCInterface
                     objSerial.Open()
                 Catch ex As Exception
                     Exception("[OpenTNCInterface.EnableHostLink]  Serial link startup, Err: " & ex.ToString)
+                    Return False
                 End Try
                 ' Replies are accumulated, so "RDY" is still found when it arrives split across
                 ' reads or after other text.
