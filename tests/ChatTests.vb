@@ -71,6 +71,23 @@ Public Class ChatTests
             Assert.Equal({"PING W1AW 1", "ARQBW 500MAX", "ARQCALL W1AW 5"}, lstCommands)
             Assert.Equal(New Byte() {DataType.RcvdARQ, 65, 66, 67}, CType(queSessionEvents.Dequeue, Byte()))
             Assert.Equal(New Byte() {DataType.RcvdFEC, 68}, CType(queSessionEvents.Dequeue, Byte()))
+
+            ' A CRC fault reply to a command sent does not hold up the replies after it.
+            objTNC.SendCommandToTNC("ARQCALL W1AW 5")
+            objControl.Write(GetBytes("CRCFAULT" & vbCr & "DISCONNECTED" & vbCr), 0, 22)
+            Assert.True(SpinWait.SpinUntil(Function() lstCommands.Count = 4, 5000))
+            Assert.Equal("DISCONNECTED", lstCommands(3))
+
+            ' A reply and a frame cut off by the link going down are dropped when the link is opened again.
+            objControl.Write(GetBytes("BUS"), 0, 3)
+            objData.Write({0, 4, DataType.RcvdARQ, 65}, 0, 4)
+            Thread.Sleep(300)
+            Assert.True(objTNC.OpenTNCInterfaces())
+            objControlPort.AcceptTcpClient.GetStream.Write(GetBytes("BUSY FALSE" & vbCr), 0, 11)
+            objDataPort.AcceptTcpClient.GetStream.Write({0, 2, DataType.RcvdFEC, 68}, 0, 4)
+            Assert.True(SpinWait.SpinUntil(Function() lstCommands.Count = 5 And queSessionEvents.Count = 1, 5000))
+            Assert.Equal("BUSY FALSE", lstCommands(4))
+            Assert.Equal(New Byte() {DataType.RcvdFEC, 68}, CType(queSessionEvents.Dequeue, Byte()))
         Finally
             objTNC.CloseTNCInterface()
             objMain.Dispose()

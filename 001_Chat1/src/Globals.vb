@@ -254,7 +254,7 @@ Module Globals
                 ' Single Character Skew
 
                 If strSkew.Length <> 1 Then Return False
-                If "ABCDEFHIJKLMNOPQRSTUVWXYZ".IndexOf(strSkew) = -1 Then Return False
+                If "ABCDEFGHIJKLMNOPQRSTUVWXYZ".IndexOf(strSkew) = -1 Then Return False
                 Return True
             End If
         End If

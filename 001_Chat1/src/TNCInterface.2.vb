@@ -40,8 +40,9 @@ Public Class TNCInterface
 	Dim blnBlueToothInterface As Boolean = False
 	Dim blnTCPIPDataRdyToSend As Boolean = False
 	Dim blnTCPIPControlRdyToSend As Boolean = False
+	Dim blnCmdOpen As Boolean = False
 	Dim bytTNCIBCmdBuffer() As Byte = Nothing
-	Dim bytTNCIBDataBuffer() As Byte = Nothing
+	Dim bytSessionEvents() As Byte = Nothing
 	Dim bytLastCmdDataToTNC() As Byte = Nothing
 
 	Public ReadOnly Property InterfaceType As String
@@ -98,7 +99,8 @@ Public Class TNCInterface
 		' Each open starts with empty inbound buffers so that bytes from an earlier link are not
 		' parsed as new frames.
 		bytTNCIBCmdBuffer = New Byte() {}
-		bytTNCIBDataBuffer = New Byte() {}
+		blnCmdOpen = False
+		bytSessionEvents = New Byte() {}
 
 		Select Case strInterfaceType
 			Case "TCPIP"
@@ -177,6 +179,7 @@ Public Class TNCInterface
 					objSerial.Open()
 				Catch ex As Exception
 					Exception("[OpenTNCInterface.EnableHostLink]  Serial link startup, Err: " & ex.ToString)
+					Return (False)
 				End Try
 				' Reads accumulate, so "RDY" is found even when it is split across reads. The link
 				' is ready once RDY appears anywhere within 10 s.
@@ -210,6 +213,8 @@ Public Class TNCInterface
 			ReDim Preserve bytCMDToTNC(bytCMDToTNC.Length + 1)     'Calc & append CRC for non-TCPIP Interfaces
 			GenCRC16(bytCMDToTNC, 2, bytCMDToTNC.Length - 3)
 		End If
+		bytLastCmdDataToTNC = bytCMDToTNC
+		intRetryCnt = 0
 
 		Select Case strInterfaceType
 			Case "TCPIP"
@@ -255,6 +260,8 @@ Public Class TNCInterface
 			' TCPIP frames carry no CRC, so the two trailing bytes are cut off.
 			ReDim Preserve bytDataToTNC(bytDataToTNC.Length - 3)
 		End If
+		bytLastCmdDataToTNC = bytDataToTNC
+		intRetryCnt = 0
 
 		Select Case strInterfaceType
 			Case "TCPIP"
@@ -317,6 +324,7 @@ Public Class TNCInterface
 				objTCPIPControl.Dispose()
 
 			Case "SERIAL"
+				objSerial.Close()
 
 			Case "BLUETOOTH"
 
@@ -467,7 +475,6 @@ Public Class TNCInterface
 	Private Sub objTCPIPControl_OnDataIn(ByVal sender As Object, ByVal e As nsoftware.IPWorks.IpportDataInEventArgs) Handles objTCPIPControl.OnDataIn
 		Static strCtrl As String = ""
 		Static intExBytes As Integer = 0
-		Static blnCmdOpen As Boolean = False
 		Static intOpenCmdIndex As Integer = 0
 		Static dttStartCmd As DateTime = Now
 		Static bytExpected() As Byte
@@ -519,7 +526,7 @@ Public Class TNCInterface
 								End If
 							End If
 						Next intNewIBCmdPtr
-					Else
+					ElseIf blnCmdOpen = True Then
 						Exception("[TNCInterface.objTCPIP.OnDataIn]2 1000 ms timeout on receivng cmd from TNC")
 						RaiseEvent InterfaceFault("FAULT Timeout on receiving cmd from TNC  buffer size=" & bytTNCIBCmdBuffer.Length.ToString)
 						ReDim bytExpected(-1)
@@ -554,7 +561,6 @@ Public Class TNCInterface
 
 		SyncLock objTCPIPDataLock
 
-			Static bytSessionEvents() As Byte = New Byte() {}
 			Dim intCurrentByte As Integer
 
 			AppendDataToBuffer(e.TextB, bytSessionEvents)
@@ -562,7 +568,7 @@ Public Class TNCInterface
 			' data.
 			While bytSessionEvents.Length > 4  		'Check if more than the msg length and CRC in the buffer
 				' Bytes 2 and 3 hold a big-endian payload length, and the payload starts at index
-				' 4. A length of 5 needs 9 buffered bytes. A short frame stays in the static
+				' 4. A length of 5 needs 9 buffered bytes. A short frame stays in the
 				' buffer until later reads complete it.
 				intCurrentByte = (CInt(bytSessionEvents(2)) << 8) + bytSessionEvents(3)
 				If intCurrentByte <= bytSessionEvents.Length - 4 Then

@@ -27,6 +27,7 @@ Public Class TNCInterface
 
     Private blnTCPIPDataRdyToSend As Boolean = False
     Private blnTCPIPControlRdyToSend As Boolean = False
+    Private blnProcessingTNCIBCmd As Boolean = False
 
     Private bytTNCIBCmdBuffer() As Byte = Nothing
     Private bytTNCIBDataBuffer() As Byte = Nothing
@@ -89,6 +90,7 @@ Public Class TNCInterface
         ' Called to start or restart the physical TNC Interfaces
         ' Will return True if successful, False, if not
         ReDim bytTNCIBCmdBuffer(-1)
+        blnProcessingTNCIBCmd = False
         ' Both inbound buffers start empty rather than Nothing, because AppendDataToBuffer reads
         ' their Length.
         ReDim bytTNCIBDataBuffer(-1)
@@ -211,6 +213,8 @@ Public Class TNCInterface
             ReDim Preserve bytData((bytData.Length - 1) + 2)
             GenCRC16(bytData, 0, bytData.Length - 3)
         End If
+        bytLastCmdDataToTNC = bytData
+        intRetryCnt = 0
 
         Select Case strInterfaceType
             Case "TCPIP"
@@ -252,6 +256,8 @@ Public Class TNCInterface
             ' Over TCPIP the CRC bytes are dropped, leaving n + 2 bytes: header plus payload.
             ReDim Preserve bytLeaderData(bytLeaderData.Length - 3)
         End If
+        bytLastCmdDataToTNC = bytLeaderData
+        intRetryCnt = 0
 
         Select Case strInterfaceType
             Case "TCPIP"
@@ -319,7 +325,7 @@ Public Class TNCInterface
                 objTCPIPControl.Dispose()
 
             Case "SERIAL"
-
+                objSerial.Close()
 
             Case "BLUETOOTH"
 
@@ -371,8 +377,8 @@ Public Class TNCInterface
             queSessionEvents.Enqueue("P  " & "*** ARDOP_Win TNC " & strCMD & vbLf)
             Return True
         ElseIf strCMD = "CRCFAULT" Then
-            ' Each CRCFAULT increments intRetryCnt. Under 3 it is logged as a resend, otherwise as
-            ' exceeded. Both paths return False.
+            ' Each CRCFAULT increments intRetryCnt, which each command or data frame sent resets.
+            ' Under 3 it is logged as a resend, otherwise as exceeded. Both paths return False.
             intRetryCnt += 1
             If intRetryCnt < 3 Then
                 Exception("[TNCInterface.ProcessCmdFromTNC] CRCFAULT retry count = " & intRetryCnt.ToString & " Resend " & GetInfoFromDataCMDSent(bytLastCmdDataToTNC))
@@ -526,7 +532,6 @@ Public Class TNCInterface
 
         '...Statics are thread safe, variables are not
         Static strTNCIBCmdBuffer As String = ""
-        Static blnProcessingTNCIBCmd As Boolean = False
         Static intCmdStartPtr As Integer = 0
         Static tmLastIncompleteTNCIBCmdPtrTimeout As DateTime = Now
         Static bytMsg() As Byte
@@ -620,11 +625,6 @@ Public Class TNCInterface
 
         SyncLock objTCPIPDataLock
 
-            '...Statics are thread safe, variables are not
-            Static bytTNCIBDataBuffer(-1) As Byte
-
-            ' The buffer here is a Static local that hides the class field of the same name.
-            ' Resetting the field in OpenTNCInterfaces does not empty this one.
             AppendDataToBuffer(e.TextB, bytTNCIBDataBuffer)
 
             ' A buffer holding only a 2-byte header, even one announcing length 0, waits for more
