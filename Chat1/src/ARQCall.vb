@@ -33,7 +33,7 @@ Public Class ARQCall
         End If
     End Sub
 
-    Private Sub btnCallCQ_Click(sender As System.Object, e As System.EventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(sender As System.Object, e As System.EventArgs) Handles btnCancel.Click
         Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub

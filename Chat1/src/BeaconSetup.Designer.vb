@@ -33,7 +33,7 @@ Partial Class BeaconSetup
         Me.btnUpdate = New System.Windows.Forms.Button
         Me.btnAbandon = New System.Windows.Forms.Button
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.btnHelp = New System.Windows.Forms.Button
         Me.Ipport1 = New nsoftware.IPWorks.Ipport(Me.components)
         Me.Label4 = New System.Windows.Forms.Label
         Me.Label5 = New System.Windows.Forms.Label
@@ -127,15 +127,15 @@ Partial Class BeaconSetup
         Me.ToolTip1.SetToolTip(Me.btnAbandon, "Close form and abandon all edits. ")
         Me.btnAbandon.UseVisualStyleBackColor = False
         '
-        'Button1
+        'btnHelp
         '
-        Me.Button1.Location = New System.Drawing.Point(38, 199)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(74, 27)
-        Me.Button1.TabIndex = 10
-        Me.Button1.Text = "Help"
-        Me.ToolTip1.SetToolTip(Me.Button1, "Close form and abandon all edits. ")
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.btnHelp.Location = New System.Drawing.Point(38, 199)
+        Me.btnHelp.Name = "btnHelp"
+        Me.btnHelp.Size = New System.Drawing.Size(74, 27)
+        Me.btnHelp.TabIndex = 10
+        Me.btnHelp.Text = "Help"
+        Me.ToolTip1.SetToolTip(Me.btnHelp, "Close form and abandon all edits. ")
+        Me.btnHelp.UseVisualStyleBackColor = True
         '
         'Ipport1
         '
@@ -176,7 +176,7 @@ Partial Class BeaconSetup
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(594, 238)
         Me.Controls.Add(Me.Label6)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.btnHelp)
         Me.Controls.Add(Me.Label5)
         Me.Controls.Add(Me.Label4)
         Me.Controls.Add(Me.btnUpdate)
@@ -209,6 +209,6 @@ Partial Class BeaconSetup
     Friend WithEvents Ipport1 As nsoftware.IPWorks.Ipport
     Friend WithEvents Label4 As System.Windows.Forms.Label
     Friend WithEvents Label5 As System.Windows.Forms.Label
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents btnHelp As System.Windows.Forms.Button
     Friend WithEvents Label6 As System.Windows.Forms.Label
 End Class

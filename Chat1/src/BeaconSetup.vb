@@ -38,7 +38,7 @@ Public Class BeaconSetup
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
 
         Try
             Help.ShowHelp(Me, strExecutionDirectory & "ARDOP_Chat Help.chm", HelpNavigator.TopicId, "70")
