@@ -151,13 +151,13 @@ Module Globals
     ''' Gives one byte per character using Asc. An empty string gives an empty array.
     ''' </summary>
     Public Function GetBytes(ByVal strText As String) As Byte()
-        Dim blnArray(strText.Length - 1) As Byte
+        Dim bytArray(strText.Length - 1) As Byte
 
-        For intCtr As Integer = 0 To blnArray.Length - 1
-            blnArray(intCtr) = Asc(strText.Substring(intCtr, 1))
+        For intCtr As Integer = 0 To bytArray.Length - 1
+            bytArray(intCtr) = Asc(strText.Substring(intCtr, 1))
         Next
 
-        Return blnArray
+        Return bytArray
     End Function
 
     ''' <summary>
@@ -216,7 +216,7 @@ Module Globals
     ''' for length only, and the part after it must be 0 to 15 or one letter from the listed set.
     ''' </summary>
     Public Function CheckValidCallsignSyntax(ByVal strCallsign As String) As Boolean
-        Dim blnError As Boolean, intDash As Integer, strBase As String, strSkew As String,
+        Dim intDash As Integer, strBase As String, strSkew As String,
         strValid As String = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ"
 
         strCallsign = strCallsign.Trim.ToUpper
