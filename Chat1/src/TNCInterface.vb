@@ -406,26 +406,26 @@ Public Class TNCInterface
         Dim Poly As Integer = 34832
         Dim RegCounter As Integer = intSeed ' &HFFFF
         Dim bytBit As Byte
-        Dim signBit As Boolean
+        Dim blnDataBit As Boolean
 
         For ByteCounter As Integer = intStartIndex To intStopIndex
             For bitnum As Integer = 7 To 0 Step -1
-                bytBit = CByte(Data(ByteCounter) And CByte(2 ^ bitnum))
+                bytBit = Data(ByteCounter) And CByte(2 ^ bitnum)
 
                 'Calculate new CRC Register
                 If (RegCounter And 32768) = 32768 Then
-                    signBit = CBool(If(bytBit, 1, 0))
+                    blnDataBit = bytBit <> 0
                     'shift the register one bit to the left
-                    If signBit Then
+                    If blnDataBit Then
                         RegCounter = 65535 And (1 + 2 * RegCounter)
                     Else
                         RegCounter = 65535 And (2 * RegCounter)
                     End If
                     RegCounter = RegCounter Xor Poly
                 Else
-                    signBit = CBool(If(bytBit, 1, 0))
+                    blnDataBit = bytBit <> 0
                     'shift the register one bit to the left
-                    If signBit Then
+                    If blnDataBit Then
                         RegCounter = 65535 And (1 + 2 * RegCounter)
                     Else
                         RegCounter = 65535 And (2 * RegCounter)
@@ -447,27 +447,27 @@ Public Class TNCInterface
         Dim Poly As Integer = 34832
         Dim RegCounter As Integer = intSeed ' &HFFFF
         Dim bytBit As Byte
-        Dim signBit As Boolean
+        Dim blnDataBit As Boolean
 
         ' Data shorter than 2 bytes makes the index at the comparison out of range.
         For ByteCounter As Integer = 0 To Data.Length - 3
             For bitnum As Integer = 7 To 0 Step -1
-                bytBit = CByte(Data(ByteCounter) And CByte(2 ^ bitnum))
+                bytBit = Data(ByteCounter) And CByte(2 ^ bitnum)
 
                 'Calculate new CheckSum Register
                 If (RegCounter And 32768) = 32768 Then
-                    signBit = CBool(If(bytBit, 1, 0))
+                    blnDataBit = bytBit <> 0
                     'shift the register one bit to the left
-                    If signBit Then
+                    If blnDataBit Then
                         RegCounter = 65535 And (1 + 2 * RegCounter)
                     Else
                         RegCounter = 65535 And (2 * RegCounter)
                     End If
                     RegCounter = RegCounter Xor Poly
                 Else
-                    signBit = CBool(If(bytBit, 1, 0))
+                    blnDataBit = bytBit <> 0
                     'shift the register one bit to the left
-                    If signBit Then
+                    If blnDataBit Then
                         RegCounter = 65535 And (1 + 2 * RegCounter)
                     Else
                         RegCounter = 65535 And (2 * RegCounter)
@@ -534,7 +534,6 @@ Public Class TNCInterface
         Static strTNCIBCmdBuffer As String = ""
         Static intCmdStartPtr As Integer = 0
         Static tmLastIncompleteTNCIBCmdPtrTimeout As DateTime = Now
-        Static bytMsg() As Byte
 
         Dim bytInCmdBuffer() As Byte
         Dim bytRemainingBuffer() As Byte
@@ -587,7 +586,6 @@ Public Class TNCInterface
                     Else
                         Exception("[TNCInterface.objTCPIP.OnDataIn]2 1000 ms timeout on receivng cmd from TNC")
                         RaiseEvent InterfaceFault("FAULT Timeout on receiving cmd from TNC  buffer size=" & bytTNCIBCmdBuffer.Length.ToString)
-                        bytMsg = {}
                         bytTNCIBCmdBuffer = New Byte(1) {}
                         blnProcessingTNCIBCmd = False
                         intCmdStartPtr = 0
