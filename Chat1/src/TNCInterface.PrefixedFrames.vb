@@ -42,7 +42,7 @@ Public Class TNCInterface
 	Dim blnTCPIPControlRdyToSend As Boolean = False
 	Dim blnCmdOpen As Boolean = False
 	Dim bytTNCIBCmdBuffer() As Byte = Nothing
-	Dim bytSessionEvents() As Byte = Nothing
+	Dim bytTNCIBDataBuffer() As Byte = Nothing
 	Dim bytLastCmdDataToTNC() As Byte = Nothing
 
 	Public ReadOnly Property InterfaceType As String
@@ -100,7 +100,7 @@ Public Class TNCInterface
 		' parsed as new frames.
 		bytTNCIBCmdBuffer = New Byte() {}
 		blnCmdOpen = False
-		bytSessionEvents = New Byte() {}
+		bytTNCIBDataBuffer = New Byte() {}
 
 		Select Case strInterfaceType
 			Case "TCPIP"
@@ -390,24 +390,24 @@ Public Class TNCInterface
 	'Lifted from ARDOP's Tnc.c
 	Private Sub GenCRC16(ByRef Data() As Byte, ByVal intStartIndex As Integer, ByVal intStopIndex As Integer, Optional ByVal intSeed As Integer = &HFFFF)
 		Dim CRC As Integer, intPoly As Integer
-		Dim CROVER As Boolean
-		Dim bytCurrByte As Integer
+		Dim blnDataBit As Boolean
+		Dim intIndex As Integer
 		Dim j As Integer
 
 		intPoly = &H8820
 		CRC = intSeed
-		For bytCurrByte = intStartIndex To intStopIndex
+		For intIndex = intStartIndex To intStopIndex
 			For j = 7 To 0 Step -1
-				' Set CROVER flag from the current data bit      
-				CROVER = Data(bytCurrByte) And CByte(2 ^ j)
+				' Set blnDataBit flag from the current data bit      
+				blnDataBit = Data(intIndex) And CByte(2 ^ j)
 				If (CRC And &H8000) = &H8000 Then
-					If CROVER Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
+					If blnDataBit Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
 					CRC = CRC Xor intPoly       ' <- exclusive or
 				Else
-					If CROVER Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
+					If blnDataBit Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
 				End If
 			Next j
-		Next bytCurrByte
+		Next intIndex
 		Data(intStopIndex + 1) = (CRC And &HFF00) \ 256
 		Data(intStopIndex + 2) = CRC And &HFF
 
@@ -419,24 +419,24 @@ Public Class TNCInterface
 	''' </summary>
 	Private Function CheckCRC16(ByRef Data() As Byte, Optional ByVal intSeed As Integer = &HFFFF) As Boolean
 		Dim CRC As Integer, intPoly As Integer
-		Dim CROVER As Boolean
-		Dim bytCurrByte As Integer
+		Dim blnDataBit As Boolean
+		Dim intIndex As Integer
 		Dim j As Integer
 
 		intPoly = &H8820
 		CRC = intSeed
-		For bytCurrByte = 0 To Data.Length - 3
+		For intIndex = 0 To Data.Length - 3
 			For j = 7 To 0 Step -1
-				' Set CROVER flag from the current data bit      
-				CROVER = Data(bytCurrByte) And CByte(2 ^ j)
+				' Set blnDataBit flag from the current data bit      
+				blnDataBit = Data(intIndex) And CByte(2 ^ j)
 				If (CRC And &H8000) = &H8000 Then
-					If CROVER Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
+					If blnDataBit Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
 					CRC = CRC Xor intPoly       ' <- exclusive or
 				Else
-					If CROVER Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
+					If blnDataBit Then CRC = &HFFFF And (1 + (2 * CRC)) Else CRC = &HFFFF And (2 * CRC)
 				End If
 			Next j
-		Next bytCurrByte
+		Next intIndex
 		If Data((Data.Length - 2)) = (CRC And &HFF00) \ 256 Then
 			If Data((Data.Length - 1)) = (CRC And &HFF) Then Return (True) ' Transfer was okay
 		End If
@@ -474,10 +474,8 @@ Public Class TNCInterface
 
 	Private Sub objTCPIPControl_OnDataIn(ByVal sender As Object, ByVal e As nsoftware.IPWorks.IpportDataInEventArgs) Handles objTCPIPControl.OnDataIn
 		Static strCtrl As String = ""
-		Static intExBytes As Integer = 0
 		Static intOpenCmdIndex As Integer = 0
 		Static dttStartCmd As DateTime = Now
-		Static bytExpected() As Byte
 
 		' Both OnDataIn handlers share this lock, so control and data input are never handled at
 		' the same time.
@@ -529,7 +527,6 @@ Public Class TNCInterface
 					ElseIf blnCmdOpen = True Then
 						Exception("[TNCInterface.objTCPIP.OnDataIn]2 1000 ms timeout on receivng cmd from TNC")
 						RaiseEvent InterfaceFault("FAULT Timeout on receiving cmd from TNC  buffer size=" & bytTNCIBCmdBuffer.Length.ToString)
-						ReDim bytExpected(-1)
 						ReDim bytTNCIBCmdBuffer(1)
 						blnCmdOpen = False
 						intOpenCmdIndex = 0
@@ -561,31 +558,31 @@ Public Class TNCInterface
 
 		SyncLock objTCPIPDataLock
 
-			Dim intCurrentByte As Integer
+			Dim intLen As Integer
 
-			AppendDataToBuffer(e.TextB, bytSessionEvents)
+			AppendDataToBuffer(e.TextB, bytTNCIBDataBuffer)
 			' A buffer of exactly 4 bytes is not parsed, so a zero-length frame waits for more
 			' data.
-			While bytSessionEvents.Length > 4  		'Check if more than the msg length and CRC in the buffer
+			While bytTNCIBDataBuffer.Length > 4  		'Check if more than the msg length and CRC in the buffer
 				' Bytes 2 and 3 hold a big-endian payload length, and the payload starts at index
 				' 4. A length of 5 needs 9 buffered bytes. A short frame stays in the
 				' buffer until later reads complete it.
-				intCurrentByte = (CInt(bytSessionEvents(2)) << 8) + bytSessionEvents(3)
-				If intCurrentByte <= bytSessionEvents.Length - 4 Then
+				intLen = (CInt(bytTNCIBDataBuffer(2)) << 8) + bytTNCIBDataBuffer(3)
+				If intLen <= bytTNCIBDataBuffer.Length - 4 Then
 
 					Dim bytData() As Byte
-					ReDim bytData(intCurrentByte - 1)
-					Array.Copy(bytSessionEvents, 4, bytData, 0, intCurrentByte)            ' Process the message
+					ReDim bytData(intLen - 1)
+					Array.Copy(bytTNCIBDataBuffer, 4, bytData, 0, intLen)            ' Process the message
 
-					If bytSessionEvents.Length > intCurrentByte + 4 Then    'Clear the processed data but do not clear any extra message data in the Q
-						Dim bytTrouble(bytSessionEvents.Length - (intCurrentByte + 4) - 1) As Byte
-						Array.Copy(bytSessionEvents, intCurrentByte + 4, bytTrouble, 0, bytTrouble.Length)
-						bytSessionEvents = bytTrouble
-						If blnCMDTrace Then Log("[objTCPIPData.OnDataIn]1  " & intCurrentByte.ToString & " data bytes received & appended to SessionEvents," & bytSessionEvents.Length.ToString & " bytes remaining in buffer")
+					If bytTNCIBDataBuffer.Length > intLen + 4 Then    'Clear the processed data but do not clear any extra message data in the Q
+						Dim bytInDataBuffer(bytTNCIBDataBuffer.Length - (intLen + 4) - 1) As Byte
+						Array.Copy(bytTNCIBDataBuffer, intLen + 4, bytInDataBuffer, 0, bytInDataBuffer.Length)
+						bytTNCIBDataBuffer = bytInDataBuffer
+						If blnCMDTrace Then Log("[objTCPIPData.OnDataIn]1  " & intLen.ToString & " data bytes received & appended to SessionEvents," & bytTNCIBDataBuffer.Length.ToString & " bytes remaining in buffer")
 
-					ElseIf bytSessionEvents.Length = intCurrentByte + 4 Then    'There is no extra message data
-						If blnCMDTrace Then Log("[objTCPIPData.OnDataIn]2  " & intCurrentByte.ToString & " data bytes received & appended to SessionEvents, buffer cleared")
-						ReDim bytSessionEvents(-1)
+					ElseIf bytTNCIBDataBuffer.Length = intLen + 4 Then    'There is no extra message data
+						If blnCMDTrace Then Log("[objTCPIPData.OnDataIn]2  " & intLen.ToString & " data bytes received & appended to SessionEvents, buffer cleared")
+						ReDim bytTNCIBDataBuffer(-1)
 					End If
 
 					'Send the accumulated events to the session hanlder
