@@ -17,7 +17,7 @@ Public Class AddNoise
             chkEnableNoise.Checked = True
             nudStoN.Enabled = True
             ' The value must lie from -20 to 30 dB, or NumericUpDown throws.
-            nudStoN.Value = Main.intStoNdB
+            nudStoN.Value = objMain.intStoNdB
         End If
     End Sub
 
